@@ -1,0 +1,4 @@
+Public Class UserControl_Menu
+    Inherits System.Web.UI.UserControl
+
+End Class
