@@ -7,13 +7,13 @@ CREATE TABLE staffrole (StaffRoleID INT PRIMARY KEY, StaffRoleName VARCHAR(50), 
   CanCancelDocument TINYINT, CanEditMultipleDocDetail TINYINT);
 CREATE TABLE staffs (StaffID INT PRIMARY KEY, StaffRoleID INT, StaffFirstName VARCHAR(50), StaffLastName VARCHAR(50));
 CREATE TABLE documenttype (DocumentTypeID INT PRIMARY KEY, DocumentTypeName VARCHAR(100), IsUseCompareForm TINYINT,
-  CanReceiveAmountUpToPercent DECIMAL(18,4), NewDocumentOnlyFromTemplate TINYINT, CanEditDocDetailOnlyAmount TINYINT);
+  CanReceiveAmountUpToPercent INT, NewDocumentOnlyFromTemplate TINYINT, CanEditDocDetailOnlyAmount TINYINT);
 CREATE TABLE setting (VATPercent DECIMAL(18,4), CurrencyFormat VARCHAR(20), MaterialQtyFormat VARCHAR(20),
   AuthorizeWindowWhenApproveDocument TINYINT);
 CREATE TABLE material (MaterialID INT PRIMARY KEY, MaterialCode VARCHAR(20) UNIQUE, MaterialName VARCHAR(100), MaterialTaxType INT);
 -- UnitSmallAmount: how many of the material's small unit one such unit holds
 CREATE TABLE materialunit (UnitID INT PRIMARY KEY, MaterialID INT, UnitName VARCHAR(50), UnitSmallAmount DECIMAL(18,4),
-  DefaultPrice DECIMAL(18,4), IsDefault TINYINT);
+  DefaultPrice DECIMAL(18,2), IsDefault TINYINT);
 CREATE TABLE document (DocumentID INT, ShopID INT, DocumentTypeID INT, DocumentNumber VARCHAR(30), DocumentDate DATE,
   DocumentStatus INT, FromInventoryID INT, ToInventoryID INT, RefDocumentID INT DEFAULT 0, RefShopID INT DEFAULT 0,
   DocumentRefNumber VARCHAR(50) DEFAULT '', DocumentNote VARCHAR(255) DEFAULT '', InsertStaffID INT DEFAULT 0,
@@ -21,7 +21,7 @@ CREATE TABLE document (DocumentID INT, ShopID INT, DocumentTypeID INT, DocumentN
   PRIMARY KEY (DocumentID, ShopID));
 -- RefDocDetailID: the transfer line a receive line comes from
 CREATE TABLE docdetail (DocDetailID INT AUTO_INCREMENT PRIMARY KEY, DocumentID INT, ShopID INT, MaterialID INT, UnitID INT,
-  Amount DECIMAL(18,4), PricePerUnit DECIMAL(18,4), DiscountAmount DECIMAL(18,4) DEFAULT 0, DiscountPercent DECIMAL(18,4) DEFAULT 0,
+  Amount DECIMAL(18,4), PricePerUnit DECIMAL(18,2), DiscountAmount DECIMAL(18,4) DEFAULT 0, DiscountPercent DECIMAL(18,4) DEFAULT 0,
   VATType INT, ReferenceNetPrice DECIMAL(18,4) DEFAULT 0, ReferenceProductTax DECIMAL(18,4) DEFAULT 0,
   RequestSmallAmount DECIMAL(18,4) DEFAULT 0, RefDocDetailID INT DEFAULT 0);
 

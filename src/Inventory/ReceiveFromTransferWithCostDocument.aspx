@@ -65,24 +65,24 @@
 <td runat="server" colspan="2"><button id="btnDelete" runat="server" type="button">Delete</button><button id="btnCancelMaterial" runat="server" type="button">Cancel</button></td>
 <td runat="server"><asp:TextBox ID="txtCode" runat="server" AutoPostBack="true" Width="80px" /><button id="btnSearchMaterial" runat="server" type="button">...</button></td>
 <td runat="server"><asp:Label ID="lbMaterialName" runat="server" /></td>
-<td id="tdRequestAmount" runat="server" style="text-align:center"><asp:Label ID="lbRequestAmount" runat="server" /></td>
-<td id="tdTransferOriginalAmount" runat="server" style="text-align:center"><asp:Label ID="lblOriginalTransferAmount" runat="server" /></td>
-<td id="tdTransferAmount" runat="server" style="text-align:center"><asp:Label ID="lbTransferAmount" runat="server" /><asp:HiddenField ID="hdfCompareTransferAmount" runat="server" /></td>
+<td id="tdRequestAmount" runat="server" style="text-align:center;"><asp:Label ID="lbRequestAmount" runat="server" /></td>
+<td id="tdTransferOriginalAmount" runat="server" style="text-align:center;"><asp:Label ID="lblOriginalTransferAmount" runat="server" /></td>
+<td id="tdTransferAmount" runat="server" style="text-align:center;"><asp:Label ID="lbTransferAmount" runat="server" /><asp:HiddenField ID="hdfCompareTransferAmount" runat="server" /></td>
 <td runat="server"><asp:TextBox ID="txtAmount" runat="server" Width="60px" /></td>
 <td runat="server"><asp:DropDownList ID="ddlUnit" runat="server" AutoPostBack="true" /></td>
 <td runat="server"><asp:TextBox ID="txtPricePerUnit" runat="server" Width="70px" /></td>
 <td runat="server"><asp:TextBox ID="txtDiscount" runat="server" Width="50px" /><asp:DropDownList ID="ddlDiscount" runat="server"><asp:ListItem Value="1" Text="Amount" /><asp:ListItem Value="2" Text="%" /></asp:DropDownList></td>
 <td runat="server"><asp:DropDownList ID="ddlVAT" runat="server"><asp:ListItem Value="0" Text="N" /><asp:ListItem Value="1" Text="E" /><asp:ListItem Value="2" Text="V" /></asp:DropDownList></td>
-<td id="tdTotalTransfer" runat="server" style="text-align:right"><asp:Label ID="lblTotalTransfer" runat="server" /></td>
-<td runat="server" style="text-align:right"><asp:Label ID="lbTotal" runat="server" /></td>
+<td id="tdTotalTransfer" runat="server" style="text-align:right;"><asp:Label ID="lblTotalTransfer" runat="server" /></td>
+<td runat="server" style="text-align:right;"><asp:Label ID="lbTotal" runat="server" /></td>
 <td runat="server"><button id="btnSaveMaterial" runat="server" type="button">Add</button><asp:HiddenField ID="hdfMaterialID" runat="server" /><asp:HiddenField ID="hdfMaterialUnitID" runat="server" /><asp:HiddenField ID="hdfDocDetailID" runat="server" /></td>
 </tr>
 <asp:Label ID="tr2" runat="server" />
-<tr><td id="tdDocumentSubTotal" runat="server" colspan="9" style="text-align:right"><asp:Label ID="lf1" runat="server" /></td><td style="text-align:right"><asp:Label ID="lbSubTotal" runat="server" /></td><td></td></tr>
-<tr><td id="tdDocumentDiscount" runat="server" colspan="9" style="text-align:right"><asp:Label ID="lf2" runat="server" /></td><td style="text-align:right"><asp:Label ID="lbDiscount" runat="server" /></td><td></td></tr>
-<tr><td id="tdDocumentNetPrice" runat="server" colspan="9" style="text-align:right"><asp:Label ID="lf3" runat="server" /></td><td style="text-align:right"><asp:Label ID="lbNetPrice" runat="server" /></td><td></td></tr>
-<tr><td id="tdDocumentTotalVAT" runat="server" colspan="9" style="text-align:right"><asp:Label ID="lf4" runat="server" /></td><td style="text-align:right"><asp:Label ID="lbTotalVAT" runat="server" /></td><td></td></tr>
-<tr><td id="tdDocumentGrandTotal" runat="server" colspan="9" style="text-align:right"><asp:Label ID="lf5" runat="server" /></td><td style="text-align:right"><b><asp:Label ID="lbGrandTotal" runat="server" /></b></td><td></td></tr>
+<tr><td id="tdDocumentSubTotal" runat="server" colspan="9" style="text-align:right;"><asp:Label ID="lf1" runat="server" /></td><td style="text-align:right;"><asp:Label ID="lbSubTotal" runat="server" /></td><td></td></tr>
+<tr><td id="tdDocumentDiscount" runat="server" colspan="9" style="text-align:right;"><asp:Label ID="lf2" runat="server" /></td><td style="text-align:right;"><asp:Label ID="lbDiscount" runat="server" /></td><td></td></tr>
+<tr><td id="tdDocumentNetPrice" runat="server" colspan="9" style="text-align:right;"><asp:Label ID="lf3" runat="server" /></td><td style="text-align:right;"><asp:Label ID="lbNetPrice" runat="server" /></td><td></td></tr>
+<tr><td id="tdDocumentTotalVAT" runat="server" colspan="9" style="text-align:right;"><asp:Label ID="lf4" runat="server" /></td><td style="text-align:right;"><asp:Label ID="lbTotalVAT" runat="server" /></td><td></td></tr>
+<tr><td id="tdDocumentGrandTotal" runat="server" colspan="9" style="text-align:right;"><asp:Label ID="lf5" runat="server" /></td><td style="text-align:right;"><b><asp:Label ID="lbGrandTotal" runat="server" /></b></td><td></td></tr>
 <asp:Label ID="ft" runat="server" />
 </table>
 <uc:Footer ID="Footer1" runat="server" />
