@@ -10,17 +10,7 @@ Namespace pRoMiSeLanguage
         Public Shared Function ListLangInfo(ByVal formID As Integer, ByVal groupID As Integer, ByVal itemID As Integer, ByVal langID As Integer, ByVal fileName As String) As List(Of Language_Data)
             Dim result As New List(Of Language_Data)
             Dim items As New List(Of KeyValuePair(Of Integer, String))
-            Dim path As String = fileName
-
-            ' The page builds the path with backslashes
-            If System.IO.Path.DirectorySeparatorChar <> "\"c Then
-                path = path.Replace("\"c, System.IO.Path.DirectorySeparatorChar)
-            End If
-
-            Dim doc As System.Xml.Linq.XDocument
-            Using fs As New System.IO.FileStream(path, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.Read)
-                doc = System.Xml.Linq.XDocument.Load(fs)
-            End Using
+            Dim doc = System.Xml.Linq.XDocument.Load(fileName)
 
             For Each t As System.Xml.Linq.XElement In doc.Root.Elements("Text")
                 If CInt(t.Attribute("FormID").Value) = formID AndAlso CInt(t.Attribute("GroupID").Value) = groupID AndAlso CInt(t.Attribute("LangID").Value) = langID Then
