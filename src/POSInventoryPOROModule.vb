@@ -12,13 +12,11 @@ Namespace POSInventoryPOROModule
         Private objCnn As MySqlConnection
         Private staffID As Integer
         Private invID As Integer
-        Private langID As Integer
 
         Public Sub New(ByVal objDB As POSMySQL.POSControl.CDBUtil, ByVal objCnn As MySqlConnection, ByVal staffID As Integer, ByVal invID As Integer, ByVal langID As Integer)
             Me.objCnn = objCnn
             Me.staffID = staffID
             Me.invID = invID
-            Me.langID = langID
         End Sub
 
 #Region "Database"
