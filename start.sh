@@ -14,9 +14,10 @@ rm -rf site && mkdir -p site/bin
 cp src/bin/*.dll site/bin/
 cp -r src/Inventory src/UserControl src/Resources src/Images src/Web.config stubs/*.aspx site/
 
-pkill -f fastcgi-mono-server4 || true
+[ -f /tmp/inventory-mono.pid ] && kill "$(cat /tmp/inventory-mono.pid)" 2>/dev/null || true
 [ -f /tmp/inventory-nginx.pid ] && kill "$(cat /tmp/inventory-nginx.pid)" 2>/dev/null || true
 MONO_IOMAP=all nohup fastcgi-mono-server4 /applications=/:"$ROOT/site" /socket=tcp:127.0.0.1:9000 > /tmp/inventory-mono.log 2>&1 &
+echo $! > /tmp/inventory-mono.pid
 cat > /tmp/inventory-nginx.conf <<CONF
 pid /tmp/inventory-nginx.pid;
 error_log /tmp/inventory-nginx.log;
