@@ -532,6 +532,7 @@ Public Class Inventory_ReceiveFromTransferWithCostDocument
                     ElseIf docROData.DocDetailList(i).DiscountPercent > Decimal.Zero Then
                         oldDiscountAmount = docROData.DocDetailList(i).DiscountPercent
                         ddlDiscount.SelectedValue = 2
+                        IsDiscountPercent = True
                     End If
                     NetPrice = docROData.DocDetailList(i).MaterialNetPrice
 
@@ -824,6 +825,7 @@ Public Class Inventory_ReceiveFromTransferWithCostDocument
             End Select
 
             SubMaterialTotalUp = 0.0
+            ddlDiscount.SelectedValue = 1
             For k = 0 To docROCompareData.CompareWithMaterialList.Count - 1
                 Dim ConvertRatio As Decimal = docROCompareData.CompareWithMaterialList(k).MainMaterialData.UnitRatio
                 Dim RequestAmount As Decimal = CDec((docROCompareData.MainDocument.DocDetailList(k).RequestSmallAmount * ConvertRatio).ToString(formatObject.MaterialQtyFormat, InvC))
@@ -856,6 +858,7 @@ Public Class Inventory_ReceiveFromTransferWithCostDocument
                     ElseIf docROCompareData.MainDocument.DocDetailList(k).DiscountPercent > Decimal.Zero Then
                         oldDiscountAmount = docROCompareData.MainDocument.DocDetailList(k).DiscountPercent
                         ddlDiscount.SelectedValue = 2
+                        IsDiscountPercent = True
                     End If
 
                     If docROCompareData.MainDocument.DocDetailList(k).MaterialVATType = 2 Then
@@ -870,9 +873,7 @@ Public Class Inventory_ReceiveFromTransferWithCostDocument
 
                     selIndexList = -1
                     hdfIndexList.Value = k
-                    ddlDiscount.SelectedValue = 1
                 Else
-                    ddlDiscount.SelectedValue = 1
                     strHgTrans = ""
                     If selIndexList > -1 Then
                         If CompareTransferAmount <> docROCompareData.MainDocument.DocDetailList(k).Amount Then
@@ -903,7 +904,7 @@ Public Class Inventory_ReceiveFromTransferWithCostDocument
                             Case 3, 4
                                 If docROCompareData.MainDocument.CountNoForCompare = 0 OrElse docROCompareData.MainDocument.CountNoForCompare > 1 Then
                                     sbAheadDoc.Append(" <td style=""text-align:center;"">" & (docROCompareData.CompareWithMaterialList(k).OriginalSmallAmount * docROCompareData.CompareWithMaterialList(k).MainMaterialData.UnitRatio).ToString(formatObject.MaterialQtyFormat, InvC) & "</td>")
-                                    sbAheadDoc.Append(" <td style=""text-align:center;"">" & ((docROCompareData.CompareWithMaterialList(k).OriginalSmallAmount * docROCompareData.CompareWithMaterialList(k).MainMaterialData.UnitRatio).ToString(formatObject.MaterialQtyFormat, InvC) - (docROCompareData.CompareWithMaterialList(k).RequestSmallAmount * docROCompareData.CompareWithMaterialList(k).MainMaterialData.UnitRatio).ToString(formatObject.MaterialQtyFormat, InvC)) & "</td>")
+                                    sbAheadDoc.Append(" <td style=""text-align:center;"">" & ((docROCompareData.CompareWithMaterialList(k).OriginalSmallAmount * docROCompareData.CompareWithMaterialList(k).MainMaterialData.UnitRatio).ToString(formatObject.MaterialQtyFormat, InvC) - (docROCompareData.CompareWithMaterialList(k).TransferSmallAmount * docROCompareData.CompareWithMaterialList(k).MainMaterialData.UnitRatio).ToString(formatObject.MaterialQtyFormat, InvC)) & "</td>")
                                 Else
                                     sbAheadDoc.Append(" <td style=""text-align:center;"">" & CompareTransferAmount.ToString(formatObject.MaterialQtyFormat, InvC) & "</td>")
                                 End If
@@ -938,7 +939,6 @@ Public Class Inventory_ReceiveFromTransferWithCostDocument
                         sbAheadDoc.Append("</td>")
                         sbAheadDoc.Append("</tr>")
                     Else
-                        ddlDiscount.SelectedValue = 1
                         strHgTrans = ""
                         If CompareTransferAmount <> docROCompareData.MainDocument.DocDetailList(k).Amount Then
                             strHgTrans = " style=""color:red;"""
@@ -967,9 +967,13 @@ Public Class Inventory_ReceiveFromTransferWithCostDocument
                             Case 3, 4
                                 If docROCompareData.MainDocument.CountNoForCompare = 0 OrElse docROCompareData.MainDocument.CountNoForCompare > 1 Then
                                     sbAfterDoc.Append(" <td style=""text-align:center;"">" & (docROCompareData.CompareWithMaterialList(k).OriginalSmallAmount * docROCompareData.CompareWithMaterialList(k).MainMaterialData.UnitRatio).ToString(formatObject.MaterialQtyFormat, InvC) & "</td>")
+                                    sbAfterDoc.Append(" <td style=""text-align:center;"">" & ((docROCompareData.CompareWithMaterialList(k).OriginalSmallAmount * docROCompareData.CompareWithMaterialList(k).MainMaterialData.UnitRatio).ToString(formatObject.MaterialQtyFormat, InvC) - (docROCompareData.CompareWithMaterialList(k).TransferSmallAmount * docROCompareData.CompareWithMaterialList(k).MainMaterialData.UnitRatio).ToString(formatObject.MaterialQtyFormat, InvC)) & "</td>")
+                                Else
+                                    sbAfterDoc.Append(" <td style=""text-align:center;"">" & CompareTransferAmount.ToString(formatObject.MaterialQtyFormat, InvC) & "</td>")
                                 End If
+                            Case Else
+                                sbAfterDoc.Append(" <td style=""text-align:center;"">" & CompareTransferAmount.ToString(formatObject.MaterialQtyFormat, InvC) & "</td>")
                         End Select
-                        sbAfterDoc.Append(" <td style=""text-align:center;"">" & (docROCompareData.CompareWithMaterialList(k).OriginalSmallAmount * docROCompareData.CompareWithMaterialList(k).MainMaterialData.UnitRatio).ToString(formatObject.MaterialQtyFormat, InvC) & "</td>")
                         sbAfterDoc.Append("<td style=""text-align:center;"">" & docROCompareData.MainDocument.DocDetailList(k).Amount.ToString(formatObject.MaterialQtyFormat, InvC) & "<input name=""hdf_m_" & k & """ type=""hidden"" id=""hdf_m_" & k & """ value=""" & docROCompareData.MainDocument.DocDetailList(k).Amount.ToString(formatObject.MaterialQtyFormat, InvC) & """></td>")
 
                         sbAfterDoc.Append("<td style=""text-align:left;"">" & docROCompareData.MainDocument.DocDetailList(k).UnitName & "</td>")
@@ -1030,7 +1034,7 @@ Public Class Inventory_ReceiveFromTransferWithCostDocument
                 lblOriginalTransferAmount.Text = TransferOriginalAmount.ToString(formatObject.CurrencyFormat, InvC)
                 lbTransferAmount.Text = SubMaterialSmallAmount.ToString(formatObject.CurrencyFormat, InvC)
                 txtDiscount.Text = oldDiscountAmount.ToString(formatObject.CurrencyFormat, InvC)
-                lblTotalTransfer.Text = ReferenceNetPrice.ToString(formatObject.MaterialQtyFormat, InvC)
+                lblTotalTransfer.Text = ReferenceNetPrice.ToString(formatObject.CurrencyFormat, InvC)
 
                 Select Case actionBy
                     Case FocusControl.Amount, FocusControl.Price, FocusControl.Discount, FocusControl.VAT
@@ -1724,7 +1728,6 @@ Public Class Inventory_ReceiveFromTransferWithCostDocument
             ' Add Material To DocDetail Into Backend --
             If objInv.AddDocDetailForRODocument(UseDocData, materialId, Amount, UnitId, price, discountAmount, discountPercent, vatType, resultText) = False Then
                 ClientScript.RegisterStartupScript(Me.GetType(), "myalert", "alert('" & resultText & "');", True)
-                Response.Redirect("../default.aspx?a=1&LangID=" & langID & "&StaffID=" & staffID & "&StaffRoleID=" & staffRoleID & "&InvenID=" & Request.QueryString("InvenID"))
                 Return False
             End If
             Return True
@@ -2129,6 +2132,7 @@ Public Class Inventory_ReceiveFromTransferWithCostDocument
                 End If
             End If
         Catch ex As Exception
+            msgResponse.Text = Server.HtmlEncode(ex.Message)
         End Try
     End Sub
 
@@ -2261,7 +2265,7 @@ Public Class Inventory_ReceiveFromTransferWithCostDocument
         Dim showScript As String = ""
         Dim action As String = Request.QueryString("Action")
 
-        showScript = "window.open('SearchMaterials.aspx?Action=" & action & "&RequestFormID=ReceiveFromTransferWithCostDocument&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url & "','_blank','location=1,status=1,scrollbars=1,width=980,height=600')"
+        showScript = "window.open('SearchMaterials.aspx?Action=" & Server.UrlEncode(action) & "&RequestFormID=ReceiveFromTransferWithCostDocument&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url & "','_blank','location=1,status=1,scrollbars=1,width=980,height=600')"
         Page.ClientScript.RegisterStartupScript(Me.GetType(), "KEY", showScript, True)
     End Sub
 

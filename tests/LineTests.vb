@@ -50,6 +50,11 @@ Public Class LineTests
         Assert.Equal("220.00", page.Text("lbSubTotal"))
         Assert.Equal("13.86", page.Text("lbTotalVAT"))
         Assert.Equal("211.86", page.Text("lbGrandTotal"))
+
+        ' editing it shows the percent and the same total
+        page = site.Get(url.Replace("Action=2", "Action=3&ModeEdit=1&DocDetailID=" & Site.Execute("SELECT MAX(DocDetailID) FROM docdetail")))
+        Assert.Equal("2", page.Value("ddlDiscount"))
+        Assert.Equal("211.86", page.Text("lbTotal"))
     End Sub
 
     <Fact>
@@ -58,8 +63,11 @@ Public Class LineTests
         Site.InsertDocument(1, Today, True)
         Dim sugar = Site.Execute("SELECT MIN(DocDetailID) FROM docdetail WHERE DocumentID = 5 AND ShopID = 1 AND MaterialID = 1")
         Dim edit = Site.Page & "&Action=3&ModeEdit=1&DocDetailID=" & sugar & "&DocumentID=5&DocumentShopID=1"
+        Site.Execute("UPDATE docdetail SET DiscountAmount = 0, DiscountPercent = 10 WHERE DocDetailID = @p0", sugar)
         Dim page = site.Get(edit)
         Assert.Equal("2.00", page.Value("txtAmount"))
+        Assert.Equal("2", page.Value("ddlDiscount"))
+        Assert.Equal("211.86", page.Text("lbTotal"))
 
         ' 2 boxes transferred, up to 10 percent more may be received
         page = site.PostBack(page, "btnSaveMaterial", Site.Changes("txtAmount", "2.3"))
@@ -69,8 +77,15 @@ Public Class LineTests
         Dim saved = site.PostBack(site.Get(edit), "btnSaveMaterial", Site.Changes("txtAmount", "2.2"))
         Assert.Equal(302, saved.Status)
         Assert.Equal(2.2D, CDec(Site.Execute("SELECT Amount FROM docdetail WHERE DocDetailID = @p0", sugar)))
+        Assert.Equal(10D, CDec(Site.Execute("SELECT DiscountPercent FROM docdetail WHERE DocDetailID = @p0", sugar)))
 
         Assert.Contains("Action=2&DocumentID=5&DocumentShopID=1&", site.PostBack(edit, "btnCancelMaterial").Location)
+
+        ' a line deleted meanwhile, in another window, is not saved, and the page says why
+        Dim rice = Site.Execute("SELECT MAX(DocDetailID) FROM docdetail WHERE DocumentID = 5 AND ShopID = 1")
+        page = site.Get(edit.Replace("DocDetailID=" & sugar, "DocDetailID=" & rice))
+        Site.Execute("DELETE FROM docdetail WHERE DocDetailID = @p0", rice)
+        Assert.Contains("out of range", site.PostBack(page, "btnSaveMaterial", Nothing).Text("msgResponse"))
     End Sub
 
     <Fact>
@@ -88,7 +103,8 @@ Public Class LineTests
         Dim url = Site.InsertDocument(2, Today, True) & "&Action=2"
         Dim page = site.PostBack(url, "txtCode", Site.Changes("txtCode", "M003"))
         Dim added = site.PostBack(page, "btnSaveMaterial", Nothing)
-        Assert.Contains("/default.aspx?a=1&", added.Location)
+        Assert.Equal(200, added.Status)
+        Assert.Contains("alert('Lines can be changed on a saved document only')", added.Html)
         Assert.Equal(2L, Lines())
 
         Dim sugar = Site.Execute("SELECT MIN(DocDetailID) FROM docdetail WHERE DocumentID = 5 AND ShopID = 1")

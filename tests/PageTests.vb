@@ -53,6 +53,12 @@ Public Class PageTests
         Assert.Contains("checkbl.gif", page.Html)
         Assert.DoesNotContain("id=""thRequestAmount"" style=""display:none;""", page.Html)
         Assert.Equal("414.70", page.Text("lbGrandTotal"))
+
+        ' a partly received transfer adds the received column, on the rows below the edited line too
+        Site.Execute("UPDATE document SET DocumentStatus = 3 WHERE DocumentID = 1 AND ShopID = 2")
+        Dim sugar = Site.Execute("SELECT MIN(DocDetailID) FROM docdetail WHERE DocumentID = 5 AND ShopID = 1")
+        page = site.Get(Site.Page & "&Action=3&ModeEdit=1&DocDetailID=" & sugar & "&DocumentID=5&DocumentShopID=1")
+        Assert.Contains("Rice</td><td style=""text-align:center;"">6.00</td> <td style=""text-align:center;"">5.00</td> <td style=""text-align:center;"">0</td><td style=""text-align:center;"">5.00<input", page.Html)
     End Sub
 
     <Fact>
