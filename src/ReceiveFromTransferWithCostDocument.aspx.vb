@@ -311,11 +311,11 @@ Public Class Inventory_ReceiveFromTransferWithCostDocument
             lblTransferAmount.Style.Add("display", "none")
             lblTotalTransfer.Style.Add("display", "none")
             '--
-            tdDocumentSubTotal.ColSpan = 9
-            tdDocumentDiscount.ColSpan = 9
-            tdDocumentNetPrice.ColSpan = 9
-            tdDocumentTotalVAT.ColSpan = 9
-            tdDocumentGrandTotal.ColSpan = 9
+            tdDocumentSubTotal.ColSpan = COLSPAN_NORMALFORM
+            tdDocumentDiscount.ColSpan = COLSPAN_NORMALFORM
+            tdDocumentNetPrice.ColSpan = COLSPAN_NORMALFORM
+            tdDocumentTotalVAT.ColSpan = COLSPAN_NORMALFORM
+            tdDocumentGrandTotal.ColSpan = COLSPAN_NORMALFORM
             '--
             txtCode.Enabled = True
             btnSearchMaterial.Visible = True
