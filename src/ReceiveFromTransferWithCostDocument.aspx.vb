@@ -632,8 +632,8 @@ Public Class Inventory_ReceiveFromTransferWithCostDocument
             trEdit.Style.Add("display", "none")
         End If
         '-- Without Sub Total Label ------
-        tr1.Text = CType(sbAheadDoc.ToString(), String)
-        tr2.Text = CType(sbAfterDoc.ToString(), String)
+        tr1.Text = sbAheadDoc.ToString()
+        tr2.Text = sbAfterDoc.ToString()
 
         If focusWOQty Then
             ' Search Material in MaterialDB By Code and Name from Document Detail List --
@@ -845,7 +845,7 @@ Public Class Inventory_ReceiveFromTransferWithCostDocument
                     selMaterialVatType = docROCompareData.MainDocument.DocDetailList(k).MaterialVATType
 
                     SubMaterialSmallAmount = (docROCompareData.CompareWithMaterialList(k).OriginalSmallAmount * docROCompareData.CompareWithMaterialList(k).MainMaterialData.UnitRatio).ToString(formatObject.MaterialQtyFormat, InvC) - (docROCompareData.CompareWithMaterialList(k).TransferSmallAmount * docROCompareData.CompareWithMaterialList(k).MainMaterialData.UnitRatio).ToString(formatObject.MaterialQtyFormat, InvC)
-                    TransferOriginalAmount = CDec(CompareTransferAmount + SubMaterialSmallAmount)
+                    TransferOriginalAmount = CompareTransferAmount + SubMaterialSmallAmount
 
                     hdfCompareTransferAmount.Value = CompareTransferAmount
                     SubMaterialTotalUp = RequestAmount
@@ -1009,8 +1009,8 @@ Public Class Inventory_ReceiveFromTransferWithCostDocument
         If docROCompareData.MainDocument.DocumentStatus <> 1 Then
             trEdit.Style.Add("display", "none")
         End If
-        tr1.Text = CType(sbAheadDoc.ToString(), String)
-        tr2.Text = CType(sbAfterDoc.ToString(), String)
+        tr1.Text = sbAheadDoc.ToString()
+        tr2.Text = sbAfterDoc.ToString()
 
         If focusWOQty Then
             trEdit.Style.Add("display", "")
@@ -1340,15 +1340,12 @@ Public Class Inventory_ReceiveFromTransferWithCostDocument
     End Sub
 
     Function ShopInfo(ByVal selInvID As Integer) As String
-        Dim shopText As String
         Dim ShopName As String = ""
         Dim Invcode As String = ""
 
         objInv.GetInventoryCodeAndName(selInvID, ShopName, Invcode)
 
-        shopText = Invcode
-
-        Return shopText
+        Return Invcode
     End Function
 
     Sub DisableButton()
@@ -1528,8 +1525,8 @@ Public Class Inventory_ReceiveFromTransferWithCostDocument
 
         Select Case actionby
             Case FocusControl.Unit
-                If CDec(dPrice) > Decimal.Zero Then
-                    txtPricePerUnit.Text = CDec(dPrice).ToString(formatObject.CurrencyFormat, InvC)
+                If dPrice > Decimal.Zero Then
+                    txtPricePerUnit.Text = dPrice.ToString(formatObject.CurrencyFormat, InvC)
                 End If
         End Select
 
