@@ -1835,7 +1835,7 @@ Public Class Inventory_ReceiveFromTransferWithCostDocument
     End Function
 
     Function SaveDocument(ByRef resultText As String) As Boolean
-        Dim NewDustrDate As New DateTime(RdoDocs_DdlYear.SelectedValue, RdoDocs_DdlMonth.SelectedValue, RdoDocs_DdlDay.SelectedValue)
+        Dim NewDocumentDate As New DateTime(RdoDocs_DdlYear.SelectedValue, RdoDocs_DdlMonth.SelectedValue, RdoDocs_DdlDay.SelectedValue)
         Dim Note As String = txtNote.Text.Replace("'", "").Replace("=", "")
         Dim RefDoc As String = txtInvoice.Text.Replace("'", "").Replace("=", "")
         Dim UseDocData As Document_Data
@@ -1850,7 +1850,7 @@ Public Class Inventory_ReceiveFromTransferWithCostDocument
         End If
 
         '-- Return T/F  ReceiveGoodFromTransferWithConst---- 
-        If objInv.SaveROFromTransferDocumentDataIntoDB(UseDocData, NewDustrDate, Note, RefDoc, resultText) Then
+        If objInv.SaveROFromTransferDocumentDataIntoDB(UseDocData, NewDocumentDate, Note, RefDoc, resultText) Then
             Return True
         Else
             Return False
