@@ -1924,12 +1924,10 @@ Public Class Inventory_ReceiveFromTransferWithCostDocument
         Dim existDoc As Boolean
         '-- Step Check Document  UseCompareForm
         '-- True == CompareDocument_SearchWorkingDocumentForThisStaff
-        '-- STEPNEXT 1
         If docTypeProperty.IsUseCompareForm Then
             If objInv.CompareDocument_SearchWorkingDocumentForThisStaff(StaffID, DocumentTypeID, existDoc, docROCompareData, resultText) Then
                 '-- Step Check Compare DocumentStatus == 0
                 '-- Have then Cancel CompareDocument
-                '-- Step End
                 If docROCompareData.MainDocument.DocumentStatus = 0 Then
                     objInv.CancelDocument(docROCompareData.MainDocument, resultText)
                     '-- Create New DocumentWithCompareMaterial_Data()
@@ -1942,13 +1940,10 @@ Public Class Inventory_ReceiveFromTransferWithCostDocument
                 docROCompareData.MainDocument.DocumentStatus = -1
             End If
             '-- Set value Compare MainDocument ID And DocumentShopID to hdfDocumentID and  hdfDocumentShopID
-            '-- Step in 1 
             hdfDocumentID.Value = docROCompareData.MainDocument.DocumentID
             hdfDocumentShopID.Value = docROCompareData.MainDocument.DocumentShopID
-            '-- End STEPNEXT 1
 
         Else
-            '-- Step in 2
             '-- No Document Create New Document --
             If objInv.SearchWorkingDocumentForThisStaff(StaffID, DocumentTypeID, existDoc, docROData, resultText) Then
                 If docROData.DocumentStatus = 0 Then
@@ -1965,10 +1960,8 @@ Public Class Inventory_ReceiveFromTransferWithCostDocument
 
             hdfDocumentID.Value = docROData.DocumentID
             hdfDocumentShopID.Value = docROData.DocumentShopID
-            '-- End STEPNEXT 2
 
         End If
-        '-- Step 3 ---
         '-- Set Button Status and ShowReport(FocusControl.Initail) ----
         DisableButton()
         ShowReport(FocusControl.Initail)
